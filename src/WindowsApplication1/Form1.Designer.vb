@@ -45,6 +45,7 @@ Partial Class Form1
         'Form1
         '
         Me.AcceptButton = Me.Button1
+        Me.AutoScale = False
         Me.AutoScaleBaseSize = New System.Drawing.Size(5, 12)
         Me.ClientSize = New System.Drawing.Size(512, 429)
         Me.Controls.Add(Me.Button1)
