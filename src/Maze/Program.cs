@@ -315,6 +315,8 @@ namespace Maze
                 // Room dimensions are unchanged here, so the existing maze and its cache remain
                 // usable with the new wall sizes.
                 initialize();
+                playerI = 1;
+                playerJ = 1;
             }
         }
         static void createMap(ref Maze maze, ref bool newMap, ref int playerI, ref int playerJ)
