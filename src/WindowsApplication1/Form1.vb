@@ -300,6 +300,7 @@ Partial Public Class Form1
             Me.Button1.Enabled = True
             Me.Refresh()
         End If
+        dialog.Dispose()
 
     End Sub
 
@@ -334,6 +335,7 @@ Partial Public Class Form1
             Next
         Next
 
+        p1.Dispose()
         p2.Dispose()
     End Sub
 
