@@ -116,13 +116,10 @@ namespace Maze
             // build empty map with border
             baseMap = new char[mapHeight, mapWidth];
 
-            int borderHeight = roomHeight;
-            int borderWidth = roomWidth;
-
             // Picks the gap that holds the side openings. With roomHeight 2 this is gap 1, so rows
             // 4 and 5 stay open on the left and right borders.
-            int borderHeightCenter = (int)Math.Ceiling((double)borderHeight / 2);
-            int borderWidthCenter = (int)Math.Ceiling((double)borderWidth / 2);
+            int borderHeightCenter = (int)Math.Ceiling((double)roomHeight / 2);
+            int borderWidthCenter = (int)Math.Ceiling((double)roomWidth / 2);
 
             for (int i = 0; i < mapHeight; i++)
             {
