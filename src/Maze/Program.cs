@@ -151,10 +151,10 @@ namespace Maze
                 {
                     // The same post positions are used in generateMap. Both must use this formula
                     // or walls will not meet their posts.
-                    int x = (i + 1) * (wallHeight + 1);
-                    int y = (j + 1) * (wallWidth + 1);
+                    int postI = (i + 1) * (wallHeight + 1);
+                    int postJ = (j + 1) * (wallWidth + 1);
 
-                    baseMap[x, y] = 'O';
+                    baseMap[postI, postJ] = 'O';
                 }
             }
         }
@@ -448,8 +448,8 @@ namespace Maze
                 for (int j = 0; j < roomWidth; j++)
                 {
                     Direction direction = room[i, j];
-                    int directionI = (i + 1) * (wallHeight + 1);
-                    int directionJ = (j + 1) * (wallWidth + 1);
+                    int postI = (i + 1) * (wallHeight + 1);
+                    int postJ = (j + 1) * (wallWidth + 1);
                     switch (direction)
                     {
                         case Direction.North:
@@ -457,25 +457,25 @@ namespace Maze
                             // border. North means decreasing row index.
                             for (int x = 1; x <= wallHeight; x++)
                             {
-                                map[directionI - x, directionJ] = '|';
+                                map[postI - x, postJ] = '|';
                             }
                             break;
                         case Direction.East:
                             for (int x = 1; x <= wallWidth; x++)
                             {
-                                map[directionI, directionJ + x] = '-';
+                                map[postI, postJ + x] = '-';
                             }
                             break;
                         case Direction.South:
                             for (int x = 1; x <= wallHeight; x++)
                             {
-                                map[directionI + x, directionJ] = '|';
+                                map[postI + x, postJ] = '|';
                             }
                             break;
                         case Direction.West:
                             for (int x = 1; x <= wallWidth; x++)
                             {
-                                map[directionI, directionJ - x] = '-';
+                                map[postI, postJ - x] = '-';
                             }
                             break;
                     }
