@@ -147,12 +147,12 @@ Partial Public Class Form1
 
             Dim rnd As New Random
 
-            Dim x As Integer = 0
-            Dim y As Integer = 0
+            Dim x As Integer = startX
+            Dim y As Integer = startY
             Array.Clear(geometry, 0, geometry.Length)
             Array.Clear(walked, 0, walked.Length)
             ' The start node counts as the first tile.
-            geometry(0, 0) = 1
+            geometry(startX, startY) = roadGeo
             Me.probed += 1
 
             Dim startTime As DateTime = DateTime.Now
